@@ -1,0 +1,307 @@
+Imports System.IO
+Imports System.Xml
+Imports System.Threading
+Namespace WindowsApplication1
+Public Class frmmain
+
+    Dim pinglists As ArrayList = New ArrayList
+    Dim urlslists As ArrayList = New ArrayList
+    Dim pingthread As Thread
+    Dim isEnd As Boolean
+    Public Delegate Sub updateListBoxInvoker(ByVal status As String)
+
+    Private Sub sendPingToUrl()
+
+        Dim exitsearchingpinger As Boolean = False
+        While (Not exitsearchingpinger And Not isEnd)
+            Dim url As String = urlslists(0).ToString()
+            Dim i As Integer = 0
+            While (i <= (pinglists.Count - 1))
+                Dim str_url As String = pinglists(i).ToString()
+                SendingPingRequest(url, str_url, "ping")
+                updateListBox("sending from " & url & " to " & str_url)
+                If (isEnd = True) Then
+                    Exit While
+                End If
+                i = i + 1
+            End While
+            urlslists.RemoveAt(0)
+            If (urlslists.Count = 0) Then
+                exitsearchingpinger = True
+            End If
+        End While
+
+    End Sub
+
+    Private Sub sendPingToUrlMultiThread()
+
+        Dim n As Integer
+        Dim exitsearchingpinger As Boolean = False
+        ' The thread reads t once, at start. The timer moves t forward only after that thread has
+        ' been started.
+        Dim startindex As Integer = t
+        n = t + gap
+        ' When another full slice would run past the end, this thread takes everything up to
+        ' Total. With gap 2 and Total 11, the thread at t = 8 covers indices 8 to 11, not 8 to 10.
+        If ((n + gap) > Total) Then
+            n = Total
+        End If
+
+        Dim lastindex As Integer
+
+        While (Not exitsearchingpinger And Not isEnd)
+
+            Dim url As String = urlslists(0).ToString()
+            Dim i As Integer = startindex
+            lastindex = n
+            While (i <= lastindex)
+                Dim str_url As String = pinglists(i).ToString()
+                SendingPingRequest(url, str_url, "ping")
+                updateListBox("sending from " & url & " to " & str_url)
+                ' Stop takes effect only after the current request returns, which can take up to
+                ' the 5-second timeout.
+                If (isEnd = True) Then
+                    Exit While
+                End If
+                i = i + 1
+
+            End While
+
+            urlslists.RemoveAt(0)
+            If (urlslists.Count = 0) Then
+                exitsearchingpinger = True
+            End If
+        End While
+
+    End Sub
+    Private Sub updateListBox(ByVal status As String)
+
+        If (Me.lststatus.InvokeRequired) Then
+
+            Dim invk As New updateListBoxInvoker(AddressOf updateListBox)
+            ' Invoke blocks the worker until the UI thread has added the item.
+            Me.Invoke(invk, status)
+
+        Else
+
+            lststatus.Items.Add(status)
+
+        End If
+
+    End Sub
+
+    Private Sub SendingPingRequest(ByVal url As String, ByVal pingurl As String, ByVal msgtype As String)
+
+        Dim request As Net.HttpWebRequest
+        Dim response As Net.WebResponse
+        Try
+            ' The request goes to the address from the URLs list. The ping list entry is only
+            ' written into the XML body.
+            request = DirectCast(Net.HttpWebRequest.Create(url), Net.HttpWebRequest)
+            request.Method = "POST"
+            request.ContentType = "application/x-www-form-urlencoded"
+            request.Timeout = 5000
+            WritePost(request, msgtype, pingurl)
+            response = request.GetResponse
+            response.Close()
+        Catch ex As Exception
+
+        End Try
+
+    End Sub
+
+    Private Shared Sub WritePost(ByVal requestInfo As Net.HttpWebRequest, ByVal msgtypepost As String, ByVal ping_url As String)
+        Dim requestStream As IO.Stream
+        requestStream = requestInfo.GetRequestStream
+        ' Disposing the writer closes the request stream. The body must be complete before
+        ' GetResponse is called.
+        Using xmlStream As XmlTextWriter = New XmlTextWriter(requestStream, System.Text.Encoding.UTF8)
+
+            xmlStream.WriteStartDocument()
+            xmlStream.WriteStartElement("insertpinglog")
+            xmlStream.WriteElementString("insertpinglog_msgtype", "ping")
+            xmlStream.WriteStartElement("insertpinglog_msgpingcontent")
+            xmlStream.WriteStartElement("datasourcepinglogd")
+            ' The first entry carries the message type value passed in, and the second carries the
+            ' ping address.
+            xmlStream.WriteElementString("datasourcepinglogd_ping_url", msgtypepost)
+            xmlStream.WriteEndElement()
+
+            xmlStream.WriteStartElement("datasourcepinglogd")
+            xmlStream.WriteElementString("datasourcepinglogd_ping_url", ping_url)
+            xmlStream.WriteEndElement()
+
+            xmlStream.WriteEndElement()
+            xmlStream.WriteEndElement()
+
+        End Using
+
+    End Sub
+
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim currentPath As String
+        currentPath = My.Application.Info.DirectoryPath
+        ' The default ping list is pinglists.txt in the application folder.
+        txtpingfile.Text = currentPath & "\pinglists.txt"
+        opnfldlg.Filter = "TXT Files|*.txt|All Files|*.*"
+        opnfldlg.FileName = String.Empty
+    End Sub
+
+    Private Sub btnopenpinglist_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnopenpinglist.Click
+        Dim filePath As String
+        opnfldlg.ShowDialog()
+        filePath = opnfldlg.FileName()
+        If (File.Exists(filePath)) Then
+            txtpingfile.Text = filePath
+        End If
+    End Sub
+
+    Private Sub btnclear_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnclear.Click
+        txturlslist.Clear()
+    End Sub
+
+    Private Sub btnimport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnimport.Click
+
+        opnfldlg.ShowDialog()
+        Dim filePath As String = opnfldlg.FileName()
+        If (File.Exists(filePath)) Then
+
+            Dim reader As TextReader = New StreamReader(filePath)
+            Dim line As String
+            Do
+                line = reader.ReadLine
+                If (line Is Nothing) Then
+
+                Else
+                    ' A newline is added only between lines, so an empty box does not start with a
+                    ' blank line.
+                    If (txturlslist.Lines.Length > 0) Then
+                        txturlslist.AppendText(Environment.NewLine & line)
+                    Else
+                        txturlslist.AppendText(line)
+                    End If
+                End If
+            Loop Until line Is Nothing
+            reader.Close()
+            reader = Nothing
+        End If
+
+    End Sub
+
+    Private Sub btnstart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnstart.Click
+
+        If (btnstart.Text = "Start") Then
+
+            Dim pingerfilepath As String = txtpingfile.Text
+            If (File.Exists(pingerfilepath)) Then
+
+                If (Not (txturlslist.Text = String.Empty)) Then
+
+                    Dim totalline As Integer
+                    Dim reader As TextReader = New StreamReader(pingerfilepath)
+                    Dim line As String
+                    Do
+                        line = reader.ReadLine
+                        If (line Is Nothing) Then
+
+                        Else
+                            Me.pinglists.Add(line)
+                        End If
+                    Loop Until line Is Nothing
+
+                    reader.Close()
+                    reader = Nothing
+
+                    totalline = txturlslist.Lines.Length
+
+                    For i As Integer = 0 To (totalline - 1)
+                        Dim collectedstr As String = txturlslist.Lines(i).ToString
+                        Dim result As Boolean = StrComp(Microsoft.VisualBasic.Left(Trim(collectedstr), Len("http://")), "http://", vbTextCompare) = 0
+                        If (result) Then
+                            Me.urlslists.Add(collectedstr)
+                        End If
+                    Next
+                    btnstart.Text = "Stop"
+                    ' This counts the thread started below as the first, so the timer adds quat -
+                    ' 1 more, one per second.
+                    cnt = 1
+                    quat = 5
+                    t = 0
+                    Total = (pinglists.Count - 1)
+                    ' Gap is the slice width, rounded down. With 12 ping lines and quat 5, Total
+                    ' is 11 and gap is Int(2.4) = 2, so the threads start at t = 0, 2, 4, 6 and 8.
+                    gap = Int(pinglists.Count / quat)
+
+                    isEnd = False
+                    pingthread = New Thread(AddressOf sendPingToUrlMultiThread)
+                    pingthread.IsBackground = True
+                    pingthread.Start()
+                    Timer1.Start()
+                    If (quat > 1) Then
+                        tmrthread.Start()
+
+                    End If
+
+
+                Else
+                    MsgBox("URLs list can not be empty.")
+
+                End If
+
+            Else
+                MsgBox("PingFile is not existing.")
+
+            End If
+
+        Else
+            btnstart.Text = "Start"
+            isEnd = True
+
+        End If
+
+    End Sub
+
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+
+        ' This watches only the most recently started thread.
+        If (pingthread.IsAlive = False) Then
+
+            btnstart.Text = "Start"
+            Timer1.Stop()
+            tmrthread.Stop()
+
+        Else
+
+            ' Clearing the list keeps it at no more than about 1000 entries while pinging runs.
+            If (lststatus.Items.Count > 1000) Then
+                lststatus.Items.Clear()
+            End If
+
+        End If
+
+    End Sub
+
+    Dim quat, t, Total, gap, cnt As Integer
+    Private Sub tmrthread_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrthread.Tick
+
+        If (cnt < quat) Then
+
+            t = t + gap
+            pingthread = New Thread(AddressOf sendPingToUrlMultiThread)
+            pingthread.IsBackground = True
+            pingthread.Start()
+            cnt = cnt + 1
+        Else
+            tmrthread.Stop()
+        End If
+
+    End Sub
+
+    Private Sub threadnobar_Scroll(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles threadnobar.Scroll
+        lblthreadno.Text = threadnobar.Value
+        quat = threadnobar.Value
+    End Sub
+
+
+End Class
+End Namespace
