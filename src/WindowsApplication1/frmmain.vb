@@ -36,7 +36,6 @@ Public Class frmmain
     Private Sub sendPingToUrlMultiThread()
 
         Dim n As Integer
-        Dim exitsearchingpinger As Boolean = False
         ' The thread reads t once, at start. The timer moves t forward only after that thread has
         ' been started.
         Dim startindex As Integer = t
@@ -48,10 +47,12 @@ Public Class frmmain
         End If
 
         Dim lastindex As Integer
+        ' Each thread walks the whole URL list itself.
+        Dim u As Integer = 0
 
-        While (Not exitsearchingpinger And Not isEnd)
+        While (u < urlslists.Count And Not isEnd)
 
-            Dim url As String = urlslists(0).ToString()
+            Dim url As String = urlslists(u).ToString()
             Dim i As Integer = startindex
             lastindex = n
             While (i <= lastindex)
@@ -67,11 +68,9 @@ Public Class frmmain
 
             End While
 
-            urlslists.RemoveAt(0)
-            If (urlslists.Count = 0) Then
-                exitsearchingpinger = True
-            End If
+            u = u + 1
         End While
+        Interlocked.Decrement(running)
 
     End Sub
     Private Sub updateListBox(ByVal status As String)
@@ -200,6 +199,8 @@ Public Class frmmain
                     Dim totalline As Integer
                     Dim reader As TextReader = New StreamReader(pingerfilepath)
                     Dim line As String
+                    Me.pinglists.Clear()
+                    Me.urlslists.Clear()
                     Do
                         line = reader.ReadLine
                         If (line Is Nothing) Then
@@ -225,7 +226,7 @@ Public Class frmmain
                     ' This counts the thread started below as the first, so the timer adds quat -
                     ' 1 more, one per second.
                     cnt = 1
-                    quat = 5
+                    quat = threadnobar.Value
                     t = 0
                     Total = (pinglists.Count - 1)
                     ' Gap is the slice width, rounded down. With 12 ping lines and quat 5, Total
@@ -233,6 +234,7 @@ Public Class frmmain
                     gap = Int(pinglists.Count / quat)
 
                     isEnd = False
+                    running = 1
                     pingthread = New Thread(AddressOf sendPingToUrlMultiThread)
                     pingthread.IsBackground = True
                     pingthread.Start()
@@ -263,8 +265,8 @@ Public Class frmmain
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
 
-        ' This watches only the most recently started thread.
-        If (pingthread.IsAlive = False) Then
+        ' The run ends once every slice has been started and every thread has ended.
+        If (cnt >= quat And running = 0) Then
 
             btnstart.Text = "Start"
             Timer1.Stop()
@@ -281,12 +283,13 @@ Public Class frmmain
 
     End Sub
 
-    Dim quat, t, Total, gap, cnt As Integer
+    Dim quat, t, Total, gap, cnt, running As Integer
     Private Sub tmrthread_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tmrthread.Tick
 
         If (cnt < quat) Then
 
             t = t + gap
+            Interlocked.Increment(running)
             pingthread = New Thread(AddressOf sendPingToUrlMultiThread)
             pingthread.IsBackground = True
             pingthread.Start()
