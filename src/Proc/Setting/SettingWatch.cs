@@ -5,7 +5,7 @@ using System.Windows;
 using Pinger.APP;
 using Pinger.Controls;
 
-namespace Pinger.Proc.Setting
+namespace Pinger.Process.Setting
 {
     public class SettingWatch
     {
