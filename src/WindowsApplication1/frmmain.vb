@@ -229,9 +229,9 @@ Public Class frmmain
                     quat = threadnobar.Value
                     t = 0
                     Total = (pinglists.Count - 1)
-                    ' Gap is the slice width, rounded down. With 12 ping lines and quat 5, Total
-                    ' is 11 and gap is Int(2.4) = 2, so the threads start at t = 0, 2, 4, 6 and 8.
-                    gap = Int(pinglists.Count / quat)
+                    ' Gap is the slice width, rounded up. With 11 ping lines and quat 6, Total is 10
+                    ' and gap is 2, so the threads start at t = 0, 2, 4, 6, 8 and 10, the last at Total.
+                    gap = Math.Ceiling(pinglists.Count / quat)
 
                     isEnd = False
                     running = 1

@@ -139,6 +139,13 @@ Public Class FrmmainTests
         Return Ctl(Of Button)(form, "btnstart")
     End Function
 
+    ' Moves the thread track bar to value as a user's scroll does.
+    Private Shared Sub SlideThreads(ByVal form As Form, ByVal value As Integer)
+        Dim bar As TrackBar = Ctl(Of TrackBar)(form, "threadnobar")
+        bar.Value = value
+        GetType(TrackBar).GetMethod("OnScroll", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(bar, {EventArgs.Empty})
+    End Sub
+
     <Fact>
     Public Sub StartShowsDefaultPingListInProgramFolder()
         Using form As frmmain = NewForm()
@@ -206,9 +213,7 @@ Public Class FrmmainTests
     <Fact>
     Public Sub TrackBarSetsThreadsAndEachStartsItsSlice()
         Using server As New PingServer, form As frmmain = NewForm()
-            Dim bar As TrackBar = Ctl(Of TrackBar)(form, "threadnobar")
-            bar.Value = 2
-            GetType(TrackBar).GetMethod("OnScroll", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(bar, {EventArgs.Empty})
+            SlideThreads(form, 2)
             Assert.Equal("2", Ctl(Of Label)(form, "lblthreadno").Text)
             Dim start As Button = Prepare(form, 6, server.Prefix & "a")
             start.PerformClick()
@@ -217,6 +222,19 @@ Public Class FrmmainTests
             Assert.Equal(9, server.Count)
             For i As Integer = 1 To 6
                 Assert.Equal(If(i >= 4, 2, 1), server.CountOf("/a http://entry" & i & ".example/"))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EveryEntryIsSentWhenThreadsDoNotDivideTheList()
+        Using server As New PingServer, form As frmmain = NewForm()
+            SlideThreads(form, 6)
+            Dim start As Button = Prepare(form, 11, server.Prefix & "a")
+            start.PerformClick()
+            Assert.True(Pump(Function() start.Text = "Start"))
+            For i As Integer = 1 To 11
+                Assert.InRange(server.CountOf("/a http://entry" & i & ".example/"), 1, 6)
             Next
         End Using
     End Sub
