@@ -39,10 +39,11 @@ Public Class frmmain
         ' The thread reads t once, at start. The timer moves t forward only after that thread has
         ' been started.
         Dim startindex As Integer = t
-        n = t + gap
-        ' When another full slice would run past the end, this thread takes everything up to
-        ' Total. With gap 2 and Total 11, the thread at t = 8 covers indices 8 to 11, not 8 to 10.
-        If ((n + gap) > Total) Then
+        n = t + gap - 1
+        ' The slice ends just before the next thread's start, so no entry is sent twice, and the
+        ' last slice ends at Total. With gap 2 and Total 10, the thread at t = 8 covers indices 8
+        ' and 9, and the one at t = 10 only index 10.
+        If (n > Total) Then
             n = Total
         End If
 
@@ -104,7 +105,13 @@ Public Class frmmain
             response = request.GetResponse
             response.Close()
         Catch ex As Exception
-
+            ' An error status comes with a response of its own, which is closed too. The failure
+            ' goes to the status list, so a ping that was not sent is not taken for sent.
+            Dim failed As Net.WebException = TryCast(ex, Net.WebException)
+            If (failed IsNot Nothing AndAlso failed.Response IsNot Nothing) Then
+                failed.Response.Close()
+            End If
+            updateListBox("failed sending from " & url & " to " & pingurl & ": " & ex.Message)
         End Try
 
     End Sub
@@ -148,9 +155,10 @@ Public Class frmmain
 
     Private Sub btnopenpinglist_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnopenpinglist.Click
         Dim filePath As String
-        opnfldlg.ShowDialog()
+        ' A cancelled dialog still holds the file chosen before, so only OK takes it.
+        Dim result As DialogResult = opnfldlg.ShowDialog()
         filePath = opnfldlg.FileName()
-        If (File.Exists(filePath)) Then
+        If (result = DialogResult.OK And File.Exists(filePath)) Then
             txtpingfile.Text = filePath
         End If
     End Sub
@@ -161,9 +169,9 @@ Public Class frmmain
 
     Private Sub btnimport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnimport.Click
 
-        opnfldlg.ShowDialog()
+        Dim result As DialogResult = opnfldlg.ShowDialog()
         Dim filePath As String = opnfldlg.FileName()
-        If (File.Exists(filePath)) Then
+        If (result = DialogResult.OK And File.Exists(filePath)) Then
 
             Dim reader As TextReader = New StreamReader(filePath)
             Dim line As String

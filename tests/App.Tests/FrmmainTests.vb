@@ -218,10 +218,10 @@ Public Class FrmmainTests
             Dim start As Button = Prepare(form, 6, server.Prefix & "a")
             start.PerformClick()
             Assert.True(Pump(Function() start.Text = "Start"))
-            ' Gap 3: the first thread runs entries 1 to 6, the second 4 to 6.
-            Assert.Equal(9, server.Count)
+            ' Gap 3: the first thread runs entries 1 to 3, the second 4 to 6.
+            Assert.Equal(6, server.Count)
             For i As Integer = 1 To 6
-                Assert.Equal(If(i >= 4, 2, 1), server.CountOf("/a http://entry" & i & ".example/"))
+                Assert.Equal(1, server.CountOf("/a http://entry" & i & ".example/"))
             Next
         End Using
     End Sub
@@ -234,7 +234,7 @@ Public Class FrmmainTests
             start.PerformClick()
             Assert.True(Pump(Function() start.Text = "Start"))
             For i As Integer = 1 To 11
-                Assert.InRange(server.CountOf("/a http://entry" & i & ".example/"), 1, 6)
+                Assert.Equal(1, server.CountOf("/a http://entry" & i & ".example/"))
             Next
         End Using
     End Sub
