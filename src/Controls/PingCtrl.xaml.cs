@@ -48,7 +48,7 @@ namespace Pinger.Controls
                 // Runs before the Checked/Unchecked handlers are attached, so loading the saved
                 // Able value into the checkbox does not set saveflg.
                 ChangeName();
-                // The timer calls AutoTextCut until the finalizer unregisters it.
+                // The timer calls AutoTextCut until the control is deleted.
                 Pinger.APP.Utility.obj.timer.Rgst(AutoTextCut, 0);
                 // Toggling the checkbox writes Able back to the ping and sets saveflg. Any
                 // exception is ignored.
@@ -206,6 +206,8 @@ namespace Pinger.Controls
                 s.Owner = App.Current.MainWindow;
                 // The control keeps whatever ShowSetting returns. The settings are then saved.
                 this.ping = s.ShowSetting(this.ping);
+                // The label and checkbox show the edited values.
+                ChangeName();
                 Static.obj.Save();
             }catch (Exception ex)
             {
@@ -227,6 +229,8 @@ namespace Pinger.Controls
                         // exception is swallowed, and the control stays in place.
                         StackPanel parent =  (StackPanel)this.Parent;
 						parent.Children.Remove(this);
+                        // The timer's hold on AutoTextCut would keep the deleted control alive.
+                        Pinger.APP.Utility.obj.timer.Remove(AutoTextCut);
                         Proc.obj.Settingwacher.Proc();
 					}
 				}

@@ -252,6 +252,10 @@ namespace Pinger.Controls
                     // throws InvalidCastException, which is logged.
                     StackPanel sp = (StackPanel)this.Parent;
                     sp.Children.Remove(this);
+                    // The URL thread and the timer let go of the deleted control, which would
+                    // otherwise stay alive for the whole session.
+                    APP.Utility.obj.urlthd.TickEvent -= new EventHandler(this.EventTick);
+                    APP.Utility.obj.timer.Remove(this.AutoTextCut);
                     // Disabled after removal, before Settingwacher.Proc runs.
                     this.Urlitem.Able = false;
                     APP.Proc.obj.Settingwacher.Proc();

@@ -21,7 +21,9 @@ namespace Pinger.Items.ERROR
             catch (Exception e)
             {
                 // デバッグ情報
-                Pinger.APP.Proc.obj.errlog.WriteErrorLog(e.Message);
+                // The main window's log cannot be written, so calling this method again would fail
+                // the same way; the error goes to the debug output instead.
+                System.Diagnostics.Debug.WriteLine(log + " : " + e.Message);
             }
         }
     }

@@ -69,7 +69,9 @@ namespace Pinger.Items.URL
                         TickEvent(this, new EventArgs());
                     }
 
-                    if (this.ThdStop)
+                    // A thread that Start has since replaced ends too, so a Stop and Start within
+                    // one sleep leave a single thread running.
+                    if (this.ThdStop || thd != Thread.CurrentThread)
                     {
                         break;
                     }
@@ -82,7 +84,12 @@ namespace Pinger.Items.URL
                 catch (Exception)
                 {
 
-                    // The thread ends only through ThdStop or a ThreadAbortException.
+                    // The thread ends only through ThdStop or a ThreadAbortException. The stop
+                    // is checked here too, since a handler that throws skips the check above.
+                    if (this.ThdStop || thd != Thread.CurrentThread)
+                    {
+                        break;
+                    }
                     continue;
                 }
             }

@@ -38,7 +38,16 @@ namespace Pinger.Items.Util
                 {
                     if (ret.Value.time < DateTime.Now)
                     {
-                        ret.Key();
+                        // A callback that throws is logged and, like any other, waits for its
+                        // next due time; the callbacks after it still run.
+                        try
+                        {
+                            ret.Key();
+                        }
+                        catch (Exception err)
+                        {
+                            APP.Proc.obj.errlog.WriteErrorLog(err.Message);
+                        }
                         // The next due time is counted from when the callback finishes, so slow
                         // callbacks push their own schedule later.
                         ret.Value.time = DateTime.Now.AddMilliseconds(ret.Value.interval);

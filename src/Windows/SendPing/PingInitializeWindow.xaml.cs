@@ -132,6 +132,9 @@ namespace Pinger.Windows.SendPing
 				System.Windows.MessageBox.Show(ex.Message);
 				//キャンセル
 				e.Cancel = true;
+                // A refused close sets Canceled again, so the dialog counts as accepted only when
+                // OK closes it.
+                this.Canceled = true;
 
                 Proc.obj.errlog.WriteErrorLog(ex.Message);
 			}

@@ -5,6 +5,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.IO;
 using System.Net;
+using System.Security;
 using System.Web;
 using Pinger.APP;
 using Pinger.Items.PingData;
@@ -96,17 +97,17 @@ namespace Pinger.Windows.Sites
                 {
 
                     Data += @"<methodName>weblogUpdates.extendedPing</methodName><params>";
-                    Data += @"<param><value>" + this.txt_p1.Text + "</value></param>";
-                    Data += @"<param><value>" + this.txt_p2.Text + "</value></param>";
-                    Data += @"<param><value>" + this.txt_p3.Text + "</value></param>";
-                    Data += @"<param><value>" + this.txt_p4.Text + "</value></param>";
+                    Data += @"<param><value>" + SecurityElement.Escape(this.txt_p1.Text) + "</value></param>";
+                    Data += @"<param><value>" + SecurityElement.Escape(this.txt_p2.Text) + "</value></param>";
+                    Data += @"<param><value>" + SecurityElement.Escape(this.txt_p3.Text) + "</value></param>";
+                    Data += @"<param><value>" + SecurityElement.Escape(this.txt_p4.Text) + "</value></param>";
                     Data += "</params></methodCall>";
                 }
                 else
                 {
                     Data += "<methodName>weblogUpdates.ping</methodName><params>";
-                    Data += @"<param><value>" + this.txt_p1.Text + "</value></param>";
-                    Data += @"<param><value>" + this.txt_p2.Text + "</value></param>";
+                    Data += @"<param><value>" + SecurityElement.Escape(this.txt_p1.Text) + "</value></param>";
+                    Data += @"<param><value>" + SecurityElement.Escape(this.txt_p2.Text) + "</value></param>";
                     Data += "</params></methodCall>";
                 }
                 // byte配列に変換
@@ -197,6 +198,7 @@ namespace Pinger.Windows.Sites
                 Static.obj.Pingdata.add2(txt_url.Text, true);
                 // Saved at once instead of waiting for the minute timer.
                 Static.obj.Save();
+                LoadList();
             }
             catch (Exception ex)
             {
@@ -212,6 +214,7 @@ namespace Pinger.Windows.Sites
             {
                 Static.obj.Pingdata.add2(txt_url.Text,false);
                 Static.obj.Save();
+                LoadList();
             }
             catch (Exception ex)
             {
