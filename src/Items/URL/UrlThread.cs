@@ -55,7 +55,9 @@ namespace Pinger.Items.URL
         //スレッド処理
         public void Tick()
         {
-            while (true)
+            // A thread that Start has since replaced ends too, so a Stop and Start within one
+            // sleep leave a single thread running. The check runs after a handler that throws too.
+            while (!this.ThdStop && thd == Thread.CurrentThread)
             {
                 try
                 {
@@ -69,9 +71,7 @@ namespace Pinger.Items.URL
                         TickEvent(this, new EventArgs());
                     }
 
-                    // A thread that Start has since replaced ends too, so a Stop and Start within
-                    // one sleep leave a single thread running.
-                    if (this.ThdStop || thd != Thread.CurrentThread)
+                    if (this.ThdStop)
                     {
                         break;
                     }
@@ -84,12 +84,7 @@ namespace Pinger.Items.URL
                 catch (Exception)
                 {
 
-                    // The thread ends only through ThdStop or a ThreadAbortException. The stop
-                    // is checked here too, since a handler that throws skips the check above.
-                    if (this.ThdStop || thd != Thread.CurrentThread)
-                    {
-                        break;
-                    }
+                    // The thread ends only through ThdStop, its replacement or a ThreadAbortException.
                     continue;
                 }
             }
