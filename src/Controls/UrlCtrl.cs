@@ -129,7 +129,7 @@ namespace Pinger.Controls
                 {
                     return;
                 }
-                Tcik();
+                Tick();
             }
             catch (Exception err)
             {
@@ -139,7 +139,7 @@ namespace Pinger.Controls
             }
         }
 
-        public void Tcik()
+        public void Tick()
         {
             // The gates run in order: enabled, then this site's due time, then the global hold
             // after any update.

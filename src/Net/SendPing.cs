@@ -30,7 +30,7 @@ namespace Pinger.Net
         /// XML-RPC のメソッド名
         /// </summary>
         [ProtoMember(2)]
-        public string Methdo { get; set; }
+        public string Method { get; set; }
         /// <summary>
         /// 送信先URL
         /// </summary>
@@ -61,7 +61,7 @@ namespace Pinger.Net
         public void Initalize()
         {
             this.Name = "";
-            this.Methdo = "";
+            this.Method = "";
             this.PingTarget = "";
             this.UseParams = new bool[] { false, false, false, false };
             this.Able = true;
@@ -86,7 +86,7 @@ namespace Pinger.Net
                 using (XmlWriter w = XmlWriter.Create(ms, new XmlWriterSettings { Encoding = new UTF8Encoding(false) }))
                 {
                     w.WriteStartElement("methodCall");
-                    w.WriteElementString("methodName", this.Methdo);
+                    w.WriteElementString("methodName", this.Method);
                     w.WriteStartElement("params");
                     for (int i = 0; i < values.Length; i++)
                     {
@@ -118,7 +118,7 @@ namespace Pinger.Net
                     reply = reader.ReadToEnd();
                 }
 
-                this.pinglogcb(APP.Utility.obj.util.now_date + "\r\n" + APP.Utility.obj.xmlparser.ReadResutl(reply));
+                this.pinglogcb(APP.Utility.obj.util.now_date + "\r\n" + APP.Utility.obj.xmlparser.ReadResult(reply));
                 this.logcb("PING [" + this.Name + "] pingを送信しました。");
             }
             catch (Exception ex)

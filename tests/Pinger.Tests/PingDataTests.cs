@@ -16,9 +16,9 @@ namespace Pinger.Tests
             Assert.Equal(73, presets);
             pingitem fc2 = data.pingdatalist["ping.fc2.com"];
             Assert.Equal("http://ping.fc2.com/", fc2.URL);
-            Assert.Equal("weblogUpdates.ping", fc2.Mehtod);
+            Assert.Equal("weblogUpdates.ping", fc2.Method);
             Assert.Equal(new[] { true, true, false, false }, fc2.parms);
-            Assert.Equal("weblogUpdates.extendedPing", data.pingdatalist["rpc.weblogs.com"].Mehtod);
+            Assert.Equal("weblogUpdates.extendedPing", data.pingdatalist["rpc.weblogs.com"].Method);
             Assert.Equal(new[] { true, true, true, true }, data.pingdatalist["rpc.weblogs.com"].parms);
 
             // The first preset is refused as a duplicate, and Init logs it through Errlog, which
@@ -44,7 +44,7 @@ namespace Pinger.Tests
             Exception add = Assert.Throws<Exception>(() => data.add2("http://rpc.example.com/ping", true));
             Assert.Equal("同じドメインが存在しています", add.Message);
             Assert.Throws<Exception>(() => data.checkUrl("http://rpc.example.com/other"));
-            Assert.Equal("weblogUpdates.ping", data.pingdatalist["rpc.example.com"].Mehtod);
+            Assert.Equal("weblogUpdates.ping", data.pingdatalist["rpc.example.com"].Method);
             Assert.Single(data.pingdatalist);
         }
 

@@ -12,7 +12,7 @@ namespace Pinger.Tests
                 + "<member><name>flerror</name><value><boolean>0</boolean></value></member>"
                 + "<member><name>message</name><value>Thanks for the ping.</value></member>"
                 + "</struct></value></param></params></methodResponse>";
-            Assert.Equal("flerror : 0\r\nmessage : Thanks for the ping.\r\n", new PingResultParse().ReadResutl(reply));
+            Assert.Equal("flerror : 0\r\nmessage : Thanks for the ping.\r\n", new PingResultParse().ReadResult(reply));
         }
 
         [Fact]
@@ -22,7 +22,7 @@ namespace Pinger.Tests
                 + "<member><name>faultCode</name><value><int>4</int></value></member>"
                 + "<member><name>faultString</name><value><string>Too many parameters.</string></value></member>"
                 + "</struct></value></fault></methodResponse>";
-            Assert.Equal("fault\r\nfaultCode : 4\r\nfaultString : Too many parameters.\r\n", new PingResultParse().ReadResutl(reply));
+            Assert.Equal("fault\r\nfaultCode : 4\r\nfaultString : Too many parameters.\r\n", new PingResultParse().ReadResult(reply));
         }
     }
 }

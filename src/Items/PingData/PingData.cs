@@ -75,7 +75,7 @@ namespace Pinger.Items.PingData
             pingitem n = new pingitem();
             n.Name = domain;
             n.URL = url;
-            n.Mehtod = method;
+            n.Method = method;
             n.parms = p;
             // At most one destination per domain. A second URL on the same host throws instead of
             // replacing the first.
@@ -227,7 +227,7 @@ namespace Pinger.Items.PingData
         /// ping送信に使う、メソッド名
         /// </summary>
         [ProtoMember(2)]
-        public string Mehtod { get; set; }
+        public string Method { get; set; }
         /// <summary>
         /// ping送信先のURL
         /// </summary>

@@ -88,11 +88,11 @@ namespace Pinger.Items.URL
         /// against it position by position.
         /// </summary>
         [ProtoMember(8)]
-        public List<Items.URL.Sub.RssData> rssdatalsit = new List<Sub.RssData>();
+        public List<Items.URL.Sub.RssData> rssdatalist = new List<Sub.RssData>();
 
         /// <summary>
         /// Shared body of == and !=: change=false returns true when equal, change=true returns true
-        /// when different. rssdatalsit is compared by count only, not by content, and Params must
+        /// when different. rssdatalist is compared by count only, not by content, and Params must
         /// be non-null on both sides.
         /// </summary>
         public static bool equal(UrlItem a, UrlItem b, bool change)
@@ -132,7 +132,7 @@ namespace Pinger.Items.URL
             {
                 return isnot;
             }
-            if(a.rssdatalsit.Count!=b.rssdatalsit.Count)
+            if(a.rssdatalist.Count!=b.rssdatalist.Count)
             {
                 return isnot;
             }
@@ -213,7 +213,7 @@ namespace Pinger.Items.URL
                 if (APP.Utility.obj.urlthd.ThdStop)
                     return;
 
-                rssdatalsit = output.List;
+                rssdatalist = output.List;
 
                 // Auto uses title and links read from the feed; otherwise the user-set Params are
                 // sent.
@@ -289,7 +289,7 @@ namespace Pinger.Items.URL
                 // change, count as unchanged.
                 bool diff = false;
 
-                if (data.List.Count != rssdatalsit.Count)
+                if (data.List.Count != rssdatalist.Count)
                 {
                     diff = true;
 
@@ -298,7 +298,7 @@ namespace Pinger.Items.URL
                 {
                     for (int i = 0; i < data.List.Count; i++)
                     {
-                        if (rssdatalsit[i].publishdate != data.List[i].publishdate)
+                        if (rssdatalist[i].publishdate != data.List[i].publishdate)
                         {
                             diff = true;
                             break;
@@ -309,7 +309,7 @@ namespace Pinger.Items.URL
 
                 // Stored before pinging, so a failing ping callback does not cause the same change
                 // to be detected again.
-                rssdatalsit = data.List;
+                rssdatalist = data.List;
 
                 if (diff)
                 {
@@ -411,7 +411,7 @@ namespace Pinger.Items.URL
             string home = "";
             string page = "";
             string rss_full = "";
-            bool frist = false;
+            bool first = false;
 
             List<Sub.RssData> list = new List<Sub.RssData>();
 
@@ -433,9 +433,9 @@ namespace Pinger.Items.URL
                 // dates all compare equal.
                 DateTime time = item.PublishDate.LocalDateTime;
 
-                if(!frist)
+                if(!first)
                 {
-                    frist = true;
+                    first = true;
                     title = feed.Title.Text;
                     if (feed.Links.Count > 0)
                     {

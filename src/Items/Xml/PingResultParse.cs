@@ -12,7 +12,7 @@ namespace Pinger.Items.Xml
         /// 返答の struct の各 member を「名前 : 値」の行にする。fault の返答は先頭に fault の行が付く。
         /// struct が無ければ返答の値をそのまま返す。
         /// </summary>
-        public string ReadResutl(string xml)
+        public string ReadResult(string xml)
         {
             XmlDocument doc = new XmlDocument();
             doc.LoadXml(xml);

@@ -69,7 +69,7 @@ namespace Pinger.Windows.SendPing
                 // Name is the only field validated before close. URL and method are taken as
                 // typed.
                 ping.Name = this.txt_name.Text;
-                ping.Methdo = this.txt_method.Text;
+                ping.Method = this.txt_method.Text;
                 ping.PingTarget = this.txt_url.Text;
 
                 //デフォルトで動かす
@@ -157,7 +157,7 @@ namespace Pinger.Windows.SendPing
                 // OK.
                 this.txt_url.Text = item.URL;
                 this.txt_name.Text = item.Name;
-                this.txt_method.Text = item.Mehtod;
+                this.txt_method.Text = item.Method;
 
                 // Expects parms to hold at least four elements. A shorter array throws here and
                 // the error is only logged.

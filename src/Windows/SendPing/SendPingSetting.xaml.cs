@@ -30,7 +30,7 @@ namespace Pinger.Windows.SendPing
             {
                 this.txt_name.Text = d.Name;
                 this.txt_url.Text = d.PingTarget;
-                this.txt_method.Text = d.Methdo;
+                this.txt_method.Text = d.Method;
                 chk_param1.IsChecked = d.UseParams[0];
                 chk_param2.IsChecked = d.UseParams[1];
                 chk_param3.IsChecked = d.UseParams[2];
@@ -43,7 +43,7 @@ namespace Pinger.Windows.SendPing
                 {
                     d.Name = this.txt_name.Text;
                     d.PingTarget = this.txt_url.Text;
-                    d.Methdo = this.txt_method.Text;
+                    d.Method = this.txt_method.Text;
                     d.UseParams[0] = chk_param1.IsChecked == true;
                     d.UseParams[1] = chk_param2.IsChecked == true;
                     d.UseParams[2] = chk_param3.IsChecked == true;

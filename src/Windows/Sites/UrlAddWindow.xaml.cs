@@ -140,7 +140,7 @@ namespace Pinger.Windows.Sites
                 string resultEncoded = reader.ReadToEnd();
 
                 // - エンコードされている文字を元に戻す -
-                resultDecoded += Pinger.APP.Utility.obj.xmlparser.ReadResutl(HttpUtility.HtmlDecode(resultEncoded));
+                resultDecoded += Pinger.APP.Utility.obj.xmlparser.ReadResult(HttpUtility.HtmlDecode(resultEncoded));
 
                 // Closing the reader also closes the response stream.
                 reader.Close();
