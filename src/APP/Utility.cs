@@ -22,12 +22,8 @@ namespace Pinger.APP
         {
             get
             {
-                Assembly exe;
-                exe = Assembly.GetExecutingAssembly();
-                string curDir;
                 // The folder of the executable, whatever the process working directory is.
-                curDir = System.IO.Path.GetDirectoryName(exe.Location);
-                return curDir;
+                return System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
             }
         }
 

@@ -158,18 +158,17 @@ namespace Pinger.Controls
                 return;
             }
 
-            Object Result;
+            Int32 result;
             try
             {
                 // Result codes: -1 means failure, 1 means an update was detected, and any other
                 // value means no change.
-                Int32 result = this.Urlitem.CheckRss();
-                Result = result;
+                result = this.Urlitem.CheckRss();
             }
             catch (Exception err)
             {
                 // An exception is treated the same as a failure result.
-                Result = -1;
+                result = -1;
                 APP.Proc.obj.errlog.WriteErrorLog(err.Message);
             }
             // The check itself runs on the calling thread. Only the label, balloon and log updates
@@ -179,13 +178,12 @@ namespace Pinger.Controls
                 try
                 {
                     // 結果吸出し
-                    Int32 _result = (Int32)Result;
-                    if (_result == -1)
+                    if (result == -1)
                     {
                         this.lbl_status.Content = "status: 失敗 " + Pinger.APP.Utility.obj.util.now_date;
                         this.Urlitem.Beforetime = DateTime.Now.AddMinutes(APP.Static.obj.Settng.appsetting.RssCheckInterval);
                     }
-                    else if (_result == 1)
+                    else if (result == 1)
                     {
                         MainWindow.CurretWindow.ShowBallon("Pinger", APP.Utility.obj.util.now_date + " - " + this.Urlitem.Name + "\r\n更新を検知しました。", false);
                         this.lbl_status.Content = "status: 更新 " + Pinger.APP.Utility.obj.util.now_date;

@@ -20,10 +20,7 @@ namespace Pinger.Controls.About
             try
             {
                 // バージョン情報取得
-                System.Reflection.Assembly asm;
-                System.Version ver;
-                asm = System.Reflection.Assembly.GetExecutingAssembly();
-                ver = asm.GetName().Version;
+                System.Version ver = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version;
                 lbl_title.Content = "Pinger Ver " + ver.Major + "." + ver.Minor;
             }
             catch (Exception)
@@ -37,7 +34,7 @@ namespace Pinger.Controls.About
             {
                 // The label text goes to the shell as it is, so it must be something the shell can
                 // open; failures are ignored.
-                System.Diagnostics.Process p = System.Diagnostics.Process.Start((string)label3.Content);
+                System.Diagnostics.Process.Start((string)label3.Content);
             }
             catch (Exception)
             {
@@ -50,8 +47,7 @@ namespace Pinger.Controls.About
             {
                 // The "mailto:" prefix makes the shell open the default mail client addressed to
                 // the label text.
-                string com = "mailto:" + (string)label6.Content;
-                System.Diagnostics.Process p = System.Diagnostics.Process.Start(com);
+                System.Diagnostics.Process.Start("mailto:" + label6.Content);
             }
             catch (Exception)
             {

@@ -375,9 +375,7 @@ namespace Pinger.Items.URL
                 {
                     skmFeedFormatters.Rss10FeedFormatter formatter = new Rss10FeedFormatter();
                     formatter.ReadFrom(reader);
-                    SyndicationFeed feed = formatter.Feed;
-                    RssData out_data = ParseData(feed, 1);
-                    return out_data;
+                    return ParseData(formatter.Feed, 1);
                 }
             }catch(Exception ex)
             {
@@ -392,9 +390,7 @@ namespace Pinger.Items.URL
             {
                 using (XmlReader reader = XmlReader.Create(url))
                 {
-                    SyndicationFeed feed = SyndicationFeed.Load(reader);
-                    RssData out_data = ParseData(feed, 2);
-                    return out_data;
+                    return ParseData(SyndicationFeed.Load(reader), 2);
                 }
             }catch(Exception ex)
             {
@@ -406,7 +402,6 @@ namespace Pinger.Items.URL
         private RssData ParseData(SyndicationFeed feed,int rss)
         {
 
-            string[] output = new string[4];
             string title = "";
             string home = "";
             string page = "";

@@ -61,10 +61,10 @@ namespace Pinger.Windows.SendPing
 
                 // Index order is blog name, blog address, article address, RSS address, the same
                 // as pingitem.parms. A null IsChecked counts as false.
-                ping.UseParams[0] = this.chk_title.IsChecked == true ? true : false; 
-                ping.UseParams[1] = this.chk_homeurl.IsChecked == true? true: false;
-                ping.UseParams[2] = this.chk_pageurl.IsChecked== true ? true : false;
-                ping.UseParams[3] = this.chk_rssurl.IsChecked == true ? true : false;
+                ping.UseParams[0] = this.chk_title.IsChecked == true;
+                ping.UseParams[1] = this.chk_homeurl.IsChecked == true;
+                ping.UseParams[2] = this.chk_pageurl.IsChecked == true;
+                ping.UseParams[3] = this.chk_rssurl.IsChecked == true;
 
                 // Name is the only field validated before close. URL and method are taken as
                 // typed.
