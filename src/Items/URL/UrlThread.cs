@@ -70,12 +70,6 @@ namespace Pinger.Items.URL
                         // are swallowed and the loop continues.
                         TickEvent(this, new EventArgs());
                     }
-
-                    if (this.ThdStop)
-                    {
-                        break;
-                    }
-                    continue;
                 }
                 catch (ThreadAbortException)
                 {
@@ -83,9 +77,7 @@ namespace Pinger.Items.URL
                 }
                 catch (Exception)
                 {
-
                     // The thread ends only through ThdStop, its replacement or a ThreadAbortException.
-                    continue;
                 }
             }
         }

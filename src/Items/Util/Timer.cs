@@ -14,8 +14,8 @@ namespace Pinger.Items.Util
         public void Start()
         {
             this.dispatcherTimer = new DispatcherTimer(DispatcherPriority.Normal);
-            // 16 * 10000 ticks = 160,000 ticks = 16 ms between checks.
-            this.dispatcherTimer.Interval = new TimeSpan(16 * 10000);
+            // 16 ms between checks.
+            this.dispatcherTimer.Interval = new TimeSpan(16 * TimeSpan.TicksPerMillisecond);
             this.dispatcherTimer.Tick += new EventHandler(dispatcherTimer_Tick);
             this.dispatcherTimer.Start();
         }
