@@ -47,7 +47,6 @@ Public Class frmmain
             n = Total
         End If
 
-        Dim lastindex As Integer
         ' Each thread walks the whole URL list itself.
         Dim u As Integer = 0
 
@@ -55,8 +54,7 @@ Public Class frmmain
 
             Dim url As String = urlslists(u).ToString()
             Dim i As Integer = startindex
-            lastindex = n
-            While (i <= lastindex)
+            While (i <= n)
                 Dim str_url As String = pinglists(i).ToString()
                 SendingPingRequest(url, str_url, "ping")
                 updateListBox("sending from " & url & " to " & str_url)
@@ -145,10 +143,8 @@ Public Class frmmain
     End Sub
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim currentPath As String
-        currentPath = My.Application.Info.DirectoryPath
         ' The default ping list is pinglists.txt in the application folder.
-        txtpingfile.Text = currentPath & "\pinglists.txt"
+        txtpingfile.Text = My.Application.Info.DirectoryPath & "\pinglists.txt"
         opnfldlg.Filter = "TXT Files|*.txt|All Files|*.*"
         opnfldlg.FileName = String.Empty
     End Sub
@@ -177,9 +173,7 @@ Public Class frmmain
             Dim line As String
             Do
                 line = reader.ReadLine
-                If (line Is Nothing) Then
-
-                Else
+                If (line IsNot Nothing) Then
                     ' A newline is added only between lines, so an empty box does not start with a
                     ' blank line.
                     If (txturlslist.Lines.Length > 0) Then
@@ -211,9 +205,7 @@ Public Class frmmain
                     Me.urlslists.Clear()
                     Do
                         line = reader.ReadLine
-                        If (line Is Nothing) Then
-
-                        Else
+                        If (line IsNot Nothing) Then
                             Me.pinglists.Add(line)
                         End If
                     Loop Until line Is Nothing
@@ -224,7 +216,7 @@ Public Class frmmain
                     totalline = txturlslist.Lines.Length
 
                     For i As Integer = 0 To (totalline - 1)
-                        Dim collectedstr As String = txturlslist.Lines(i).ToString
+                        Dim collectedstr As String = txturlslist.Lines(i)
                         Dim result As Boolean = StrComp(Microsoft.VisualBasic.Left(Trim(collectedstr), Len("http://")), "http://", vbTextCompare) = 0
                         If (result) Then
                             Me.urlslists.Add(collectedstr)
