@@ -34,15 +34,15 @@ namespace Pinger.Items.Util
             {
                 // If a callback adds or removes a registration during this loop, the enumeration
                 // throws. The error is logged and the rest of that tick is skipped.
-                foreach (var ret in this.funclist)
+                foreach (var entry in this.funclist)
                 {
-                    if (ret.Value.time < DateTime.Now)
+                    if (entry.Value.time < DateTime.Now)
                     {
                         // A callback that throws is logged and, like any other, waits for its
                         // next due time; the callbacks after it still run.
                         try
                         {
-                            ret.Key();
+                            entry.Key();
                         }
                         catch (Exception err)
                         {
@@ -50,7 +50,7 @@ namespace Pinger.Items.Util
                         }
                         // The next due time is counted from when the callback finishes, so slow
                         // callbacks push their own schedule later.
-                        ret.Value.time = DateTime.Now.AddMilliseconds(ret.Value.interval);
+                        entry.Value.time = DateTime.Now.AddMilliseconds(entry.Value.interval);
                     }
                 }
             }

@@ -69,13 +69,13 @@ namespace Pinger.Process.Setting
 
                     if(!chg)
                     {
-                        var puis = MainWindow.CurretWindow.st_ping.Children;
+                        var pingctrls = MainWindow.CurretWindow.st_ping.Children;
                         List <Net.SendPing> sp = Static.obj.Settng.pings;
                         for (int i = 0; i < sp.Count; i++)
                         {
                             // Assumes st_ping holds only PingCtrl children; any other child
                             // throws, and the tick is only logged.
-                            var pc = (Controls.PingCtrl)puis[i];
+                            var pc = (Controls.PingCtrl)pingctrls[i];
                             // Compares references, so replaced or reordered items are caught, not
                             // field changes inside the same object.
                             if (pc.ping != sp[i])
@@ -88,12 +88,12 @@ namespace Pinger.Process.Setting
 
                     if (!chg)
                     {
-                        var puis = MainWindow.CurretWindow.st_urls.Children;
+                        var urlctrls = MainWindow.CurretWindow.st_urls.Children;
                         List<Items.URL.UrlItem> ui = Static.obj.Settng.urls;
                         for (int i = 0; i < ui.Count; i++)
                         {
-                            var pc = (Controls.UrlCtrl)puis[i];
-                            if (pc.Urlitem != ui[i])
+                            var uc = (Controls.UrlCtrl)urlctrls[i];
+                            if (uc.Urlitem != ui[i])
                             {
                                 chg = true;
                                 break;
